@@ -38,54 +38,39 @@ Namespace C3DDLL
 
         ' One row per element (tangent or curve) between staStart and staEnd, cut to them.
         Public Function AppendReportAlinhamentoHorizontal(ByVal oAlignment As AeccAlignment, ByVal staStart As Double, ByVal staEnd As Double, ByVal sFileName As String, ByVal row As Long) As String
-            Try
-                Dim linhas As New List(Of String)
-                For Each oElemento As DataExtractorAlinhamentoHorizontal.Elemento In DataExtractorAlinhamentoHorizontal.Elementos(oAlignment, staStart, staEnd)
-                    linhas.Add(String.Join(vbTab, oAlignment.Name, If(oElemento.Curva, "Curva", "Tangente"), _
-                        Util.formataEstacaExibeAlinhHorizontal(oAlignment, oElemento.EstacaInicial), _
-                        Util.formataEstacaExibeAlinhHorizontal(oAlignment, oElemento.EstacaFinal), _
-                        Numero(oElemento.Comprimento), If(oElemento.Curva, Numero(oElemento.Raio), ""), _
-                        Numero(oElemento.NorteInicial), Numero(oElemento.EsteInicial), Numero(oElemento.NorteFinal), Numero(oElemento.EsteFinal)))
-                Next
-                Return Acrescenta(sFileName, linhas, row)
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return Acrescenta(sFileName, row, Function() DataExtractorAlinhamentoHorizontal.Elementos(oAlignment, staStart, staEnd).Select(Function(oElemento) _
+                String.Join(vbTab, oAlignment.Name, If(oElemento.Curva, "Curva", "Tangente"), _
+                    Util.formataEstacaExibeAlinhHorizontal(oAlignment, oElemento.EstacaInicial), _
+                    Util.formataEstacaExibeAlinhHorizontal(oAlignment, oElemento.EstacaFinal), _
+                    Numero(oElemento.Comprimento), If(oElemento.Curva, Numero(oElemento.Raio), ""), _
+                    Numero(oElemento.NorteInicial), Numero(oElemento.EsteInicial), Numero(oElemento.NorteFinal), Numero(oElemento.EsteFinal))))
         End Function
 
         ' One row of elements per circular curve between staStart and staEnd.
         Public Function AppendReportAlinhamentoHorizontalComplementar(ByVal oAlignment As AeccAlignment, ByVal staStart As Double, ByVal staEnd As Double, ByVal sFileName As String, ByVal row As Long) As String
-            Try
-                Dim linhas As New List(Of String)
-                For Each oCurva As DataExtractorAlinhamentoHorizontal.ElementosCurva In DataExtractorAlinhamentoHorizontal.Curvas(oAlignment, staStart, staEnd)
-                    linhas.Add(String.Join(vbTab, oAlignment.Name, CStr(oCurva.Numero), _
-                        Util.formataEstacaExibeAlinhHorizontal(oAlignment, oCurva.PI), _
-                        Util.formataEstacaExibeAlinhHorizontal(oAlignment, oCurva.PC), _
-                        Util.formataEstacaExibeAlinhHorizontal(oAlignment, oCurva.PT), _
-                        Numero(oCurva.Raio), Numero(oCurva.AC, 4), Numero(oCurva.T), Numero(oCurva.D), Numero(oCurva.G, 4), Numero(oCurva.E)))
-                Next
-                Return Acrescenta(sFileName, linhas, row)
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return Acrescenta(sFileName, row, Function() DataExtractorAlinhamentoHorizontal.Curvas(oAlignment, staStart, staEnd).Select(Function(oCurva) _
+                String.Join(vbTab, oAlignment.Name, CStr(oCurva.Numero), _
+                    Util.formataEstacaExibeAlinhHorizontal(oAlignment, oCurva.PI), _
+                    Util.formataEstacaExibeAlinhHorizontal(oAlignment, oCurva.PC), _
+                    Util.formataEstacaExibeAlinhHorizontal(oAlignment, oCurva.PT), _
+                    Numero(oCurva.Raio), Numero(oCurva.AC, 4), Numero(oCurva.T), Numero(oCurva.D), Numero(oCurva.G, 4), Numero(oCurva.E))))
         End Function
 
         ' One row per station from staStart every DataExtractorHorizontalPorEstaca.g_staInc, and staEnd.
         Public Function AppendReportHorizontalPorEstaca(ByVal oAlignment As AeccAlignment, ByVal staStart As Double, ByVal staEnd As Double, ByVal sFileName As String, ByVal row As Long) As String
+            Return Acrescenta(sFileName, row, Function() DataExtractorHorizontalPorEstaca.Pontos(oAlignment, staStart, staEnd).Select(Function(oPonto) _
+                String.Join(vbTab, oAlignment.Name, Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, oPonto.Estaca), Numero(oPonto.Norte), Numero(oPonto.Este))))
+        End Function
+
+        ' Appends the rows and returns the next row's number, or the error's message.
+        Private Function Acrescenta(ByVal sFileName As String, ByVal row As Long, ByVal linhas As Func(Of IEnumerable(Of String))) As String
             Try
-                Dim linhas As New List(Of String)
-                For Each oPonto As DataExtractorHorizontalPorEstaca.Ponto In DataExtractorHorizontalPorEstaca.Pontos(oAlignment, staStart, staEnd)
-                    linhas.Add(String.Join(vbTab, oAlignment.Name, Util.formataEstacaExibeHorizontalPorEstaca(oAlignment, oPonto.Estaca), Numero(oPonto.Norte), Numero(oPonto.Este)))
-                Next
-                Return Acrescenta(sFileName, linhas, row)
+                Dim novas As List(Of String) = linhas().ToList()
+                IO.File.AppendAllLines(sFileName, novas)
+                Return CStr(row + novas.Count)
             Catch ex As Exception
                 Return ex.Message
             End Try
-        End Function
-
-        Private Function Acrescenta(ByVal sFileName As String, ByVal linhas As List(Of String), ByVal row As Long) As String
-            IO.File.AppendAllLines(sFileName, linhas)
-            Return CStr(row + linhas.Count)
         End Function
 
         Private Function Numero(ByVal valor As Double, Optional ByVal casas As Integer = 3) As String

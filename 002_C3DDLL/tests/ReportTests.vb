@@ -9,6 +9,8 @@ Imports C3DDLL.C3DDLL
 ''' R 100 for 50. Expected coordinates come from that geometry.
 ''' </summary>
 Public Class ReportTests
+    Implements IDisposable
+
     Private ReadOnly retaLeste, curvaSul As AeccAlignment
     Private ReadOnly arquivo As String = IO.Path.GetTempFileName()
 
@@ -17,6 +19,10 @@ Public Class ReportTests
         Dim documento As AeccDocument = New AeccApplication().ActiveDocument
         retaLeste = documento.AlignmentsSiteless(0)
         curvaSul = documento.Database.Sites(0).Alignments(0)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        IO.File.Delete(arquivo)
     End Sub
 
     Private Shared Function Linha(ByVal ParamArray celulas() As String) As String

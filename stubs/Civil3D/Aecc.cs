@@ -34,7 +34,7 @@ namespace Autodesk.AECC.Interop.UiLand
             document.AlignmentsSiteless.AddRange(drawing.Elements("alignment").Select(AeccAlignment.Read));
             foreach (XElement site in drawing.Elements("site"))
             {
-                var aeccSite = new AeccSite { Name = (string)site.Attribute("name") };
+                var aeccSite = new AeccSite();
                 aeccSite.Alignments.AddRange(site.Elements("alignment").Select(AeccAlignment.Read));
                 document.Database.Sites.Add(aeccSite);
             }
@@ -54,7 +54,6 @@ namespace Autodesk.AECC.Interop.Land
 
     public class AeccSite
     {
-        public string Name { get; set; }
         public AeccAlignments Alignments { get; } = new AeccAlignments();
     }
 

@@ -59,7 +59,7 @@ namespace Autodesk.AutoCAD.ApplicationServices.Core
 
 namespace Autodesk.AutoCAD.DatabaseServices
 {
-    public enum UnitsValue { Undefined = 0, Feet = 2, Meters = 6 }
+    public enum UnitsValue { Feet = 2, Meters = 6 }
 
     public class Database
     {
