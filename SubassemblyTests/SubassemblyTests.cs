@@ -14,10 +14,10 @@ public class SubassemblyTests : IDisposable
         Directory.Delete(folder, true);
     }
 
-    string Lay(string dll, bool template = true)
+    string Lay(string dll)
     {
         Directory.CreateDirectory(folder);
-        foreach (string file in template ? new[] { "Civil3D.exe", "ProxyDllTemplate.tpl", dll } : new[] { "Civil3D.exe", dll })
+        foreach (string file in new[] { "Civil3D.exe", "ProxyDllTemplate.tpl", dll })
             File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, file), Path.Combine(folder, file));
         return Path.Combine(folder, "ProxyDllTemplate.tpl");
     }
@@ -62,13 +62,18 @@ public class SubassemblyTests : IDisposable
         Assert.Contains("MURO_GABIÃO Draw (editado) 1e5cdb2e637a4a188d94778dcc0b2e6b.xaml", Run("MURO_GABIAO.dll", "Subassembly.MURO_GABIÃO"));
     }
 
-    [Fact]
-    public void WithTheHelperPresentAndNoTemplateNoHelperIsBuilt()
+    [Theory]
+    [InlineData("PASSEIO_COM_BASE.dll", "Subassembly.PASSEIO_COM_BASE", "e35fa9034dd842809bf1cad069039ded")]
+    [InlineData("MURO_GABIAO.dll", "Subassembly.MURO_GABIÃO", "1e5cdb2e637a4a188d94778dcc0b2e6b")]
+    public void WithTheHelperPresentAndNoTemplateTheHelperIsLoadedAsItIs(string dll, string className, string xaml)
     {
-        Lay("PASSEIO_COM_BASE.dll", template: false);
-        string helper = Path.Combine(folder, "e35fa9034dd842809bf1cad069039ded_Proxy.dll");
-        File.WriteAllText(helper, "not built");
-        Assert.DoesNotContain("PASSEIO_COM_BASE Draw", Run("PASSEIO_COM_BASE.dll", "Subassembly.PASSEIO_COM_BASE"));
-        Assert.Equal("not built", File.ReadAllText(helper));
+        string template = Lay(dll);
+        string helper = Path.Combine(folder, xaml + "_Proxy.dll");
+        string first = Run(dll, className);
+        Assert.Contains(" Draw ", first);
+        File.Delete(template);
+        DateTime built = File.GetLastWriteTime(helper);
+        Assert.Equal(first, Run(dll, className));
+        Assert.Equal(built, File.GetLastWriteTime(helper));
     }
 }

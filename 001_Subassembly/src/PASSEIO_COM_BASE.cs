@@ -57,7 +57,7 @@ namespace Subassembly
                 else
                 {
                     //this maybe happen when this dll is not under acad production path.
-                    return;
+                    // The helper already built is then loaded as it is.
                 }
             }
 
@@ -99,7 +99,10 @@ namespace Subassembly
                 _GetOutputParametersMethod = _SubassemblyProxyClassType.GetMethod("GetOutputParameters");
                 _subassemblyProxy = Activator.CreateInstance(_SubassemblyProxyClassType);
             }
-            catch (Exception) { }  
+            catch (Exception ex)
+            {
+                throw new System.ApplicationException("Failed to load assembly " + dllFile + "!", ex);
+            }
         }
 
         static void CompileCodes(string sourceCodes, string[] assembliesReferenced, string outputDLLPath)

@@ -191,10 +191,11 @@ Public Class frmAlinhamentoHorizontal
 
     Private Sub EndStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles EndStaEdit.KeyPress
         Try
-            ' Rejected characters only beep; e.Handled is not set, so the key still reaches the
-            ' box, and GetRawStation on LostFocus does the real check.
+            ' Rejected characters beep and are kept out of the box; control keys such as Ctrl+V
+            ' still pass, and GetRawStation on LostFocus does the real check.
             If e.KeyChar <> ChrW(Keys.Back) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
@@ -205,9 +206,11 @@ Public Class frmAlinhamentoHorizontal
             Dim stationValue As Double
             Dim item As Windows.Forms.ListViewItem
 
-            item = Me.ListView.SelectedItems(0)
+            If Me.ListView.SelectedItems.Count > 0 Then
+                item = Me.ListView.SelectedItems(0)
+            End If
             If g_oAlignment Is Nothing Or item Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
             Try
@@ -237,7 +240,9 @@ Public Class frmAlinhamentoHorizontal
     Private Sub EndStaEdit_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Dim item As Windows.Forms.ListViewItem
 
-        item = Me.ListView.SelectedItems(0)
+        If Me.ListView.SelectedItems.Count > 0 Then
+            item = Me.ListView.SelectedItems(0)
+        End If
         If Not item Is Nothing Then
             item.SubItems(4).Text = EndStaEdit.Text
         End If
@@ -245,6 +250,7 @@ Public Class frmAlinhamentoHorizontal
     Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         If e.KeyChar <> ChrW(Keys.Back) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
             Beep()
+            e.Handled = Not Char.IsControl(e.KeyChar)
         End If
     End Sub
 
@@ -253,7 +259,9 @@ Public Class frmAlinhamentoHorizontal
             Dim stationValue As Double
             Dim item As Windows.Forms.ListViewItem
 
-            item = Me.ListView.SelectedItems(0)
+            If Me.ListView.SelectedItems.Count > 0 Then
+                item = Me.ListView.SelectedItems(0)
+            End If
             If g_oAlignment Is Nothing Or item Is Nothing Then
                 StartStaEdit.Text = ""
                 Exit Sub
@@ -282,7 +290,9 @@ Public Class frmAlinhamentoHorizontal
         Try
             Dim item As Windows.Forms.ListViewItem
 
-            item = Me.ListView.SelectedItems(0)
+            If Me.ListView.SelectedItems.Count > 0 Then
+                item = Me.ListView.SelectedItems(0)
+            End If
 
             If Not item Is Nothing Then
                 item.SubItems(3).Text = StartStaEdit.Text

@@ -244,6 +244,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             If ((e.KeyChar <> ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And _
                 (e.KeyChar <> CChar("."))) And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -256,10 +257,12 @@ Public Class frmAlinhamentoHorizontalComplementar
             Dim newVal As Double
             Dim oSelectedItem As ListViewItem
 
-            oSelectedItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then
+                oSelectedItem = ListView.SelectedItems(0)
+            End If
 
             If (g_oAlignment Is Nothing) Or (oSelectedItem Is Nothing) Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -292,7 +295,9 @@ Public Class frmAlinhamentoHorizontalComplementar
 
     Private Sub EndStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndStaEdit.TextChanged
         Dim oSelectedItem As ListViewItem
-        oSelectedItem = ListView.SelectedItems(0)
+        If ListView.SelectedItems.Count > 0 Then
+            oSelectedItem = ListView.SelectedItems(0)
+        End If
 
         If Not oSelectedItem Is Nothing Then
             oSelectedItem.SubItems(nStationEndIndex).Text = EndStaEdit.Text
@@ -304,6 +309,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         If ((e.KeyChar <> ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And _
             (e.KeyChar <> CChar("."))) And e.KeyChar <> "+" And e.KeyChar <> "-" Then
             Beep()
+            e.Handled = Not Char.IsControl(e.KeyChar)
         End If
     End Sub
 
@@ -312,7 +318,9 @@ Public Class frmAlinhamentoHorizontalComplementar
             Dim newVal As Double
             Dim oSelectedItem As ListViewItem
 
-            oSelectedItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then
+                oSelectedItem = ListView.SelectedItems(0)
+            End If
 
             If (g_oAlignment Is Nothing) Or (oSelectedItem Is Nothing) Then
                 StartStaEdit.Text = ""
@@ -347,7 +355,9 @@ Public Class frmAlinhamentoHorizontalComplementar
     Private Sub StartStaEdit_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartStaEdit.TextChanged
         Dim oSelectedItem As ListViewItem
         Try
-            oSelectedItem = ListView.SelectedItems(0)
+            If ListView.SelectedItems.Count > 0 Then
+                oSelectedItem = ListView.SelectedItems(0)
+            End If
 
             If Not oSelectedItem Is Nothing Then
                 oSelectedItem.SubItems(nStationStartIndex).Text = StartStaEdit.Text

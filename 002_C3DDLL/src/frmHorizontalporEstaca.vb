@@ -189,10 +189,11 @@ Public Class frmHorizontalporEstaca
         Try
 
             ' Digits, '.', '+', '-' and backspace are the accepted station characters. Any other
-            ' key only beeps and is still entered, so parsing in LostFocus is what actually checks
-            ' the text.
+            ' key beeps and is kept out, bar control keys such as Ctrl+V, so parsing in LostFocus
+            ' still checks the text.
             If e.KeyChar <> ControlChars.Back And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
                 Beep()
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch Err As Autodesk.AutoCAD.Runtime.Exception
 
@@ -210,7 +211,7 @@ Public Class frmHorizontalporEstaca
                 oListItem = ListView.SelectedItems(0)
             End If
             If g_oAlignment Is Nothing Or oListItem Is Nothing Then
-                StartStaEdit.Text = ""
+                EndStaEdit.Text = ""
                 Exit Sub
             End If
 
@@ -260,6 +261,7 @@ Public Class frmHorizontalporEstaca
 
             If e.KeyChar <> ControlChars.Back And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
                 Beep()
+                e.Handled = Not Char.IsControl(e.KeyChar)
             End If
         Catch Err As Autodesk.AutoCAD.Runtime.Exception
 

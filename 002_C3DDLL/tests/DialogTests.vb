@@ -136,6 +136,9 @@ Public Class DialogTests
             End Sub,
             Mensagem("Please input right format for station."),
             Sub(f)
+                Controle(Of ListView)(f, "ListView").SelectedItems.Clear()
+                Digita(f, "EndStaEdit", "65+0")
+                Digita(f, "StartStaEdit", "63+0")
                 Assert.Equal("xAcesso Norte|Ligação ao bairro|61+14.560|70+0.000|20", Linhas(f)(1))
                 Clica(f, "FileSelectionButton")
             End Sub,

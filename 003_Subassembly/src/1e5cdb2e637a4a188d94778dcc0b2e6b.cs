@@ -19,13 +19,11 @@ namespace Subassembly
 
 			bool recreate = false;
 			// Rebuild when the helper library is missing, or when the template's last write time
-			// is later than the library's.
+			// is later than the library's. With no template, the library already built is loaded.
 			if (!System.IO.File.Exists(proxyDllFile))
 				recreate = true;
 			else if (System.IO.File.Exists(templateFile))
 				recreate = System.IO.File.GetLastWriteTime(proxyDllFile) < System.IO.File.GetLastWriteTime(templateFile);
-			else
-				return;
 
 			if (recreate)
 			{
@@ -71,8 +69,9 @@ namespace Subassembly
 				_subassemblyProxy = System.Activator.CreateInstance(type);
 
 			}
-			catch (System.Exception)
+			catch (System.Exception ex)
 			{
+				throw new System.ApplicationException("Failed to load assembly " + dllFile + "!", ex);
 			}
 		}
 
