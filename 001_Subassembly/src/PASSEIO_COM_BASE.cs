@@ -69,10 +69,7 @@ namespace Subassembly
                 proxySourceCodes = proxySourceCodes.Replace("%SubassemblyClassName_Proxy%", "PASSEIO_COM_BASE");
                 proxySourceCodes = proxySourceCodes.Replace("%XamlFileName_Proxy%", "e35fa9034dd842809bf1cad069039ded");
                 proxySourceCodes = proxySourceCodes.Replace("%Version_Proxy%", "13.3.641.0");
-                string dependentDLL_1 = "System.Windows.Forms.dll";
-                string dependentDLL_2 = "Microsoft.CSharp.dll";
-                string dependentDLL_3 = "System.dll";
-                string[] referencedAssemblies = {dependentDLL_1, dependentDLL_2, dependentDLL_3};
+                string[] referencedAssemblies = {"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
 
                 // The old helper is deleted before compiling so that the output file cannot be
                 // left over from an earlier build.
@@ -88,16 +85,16 @@ namespace Subassembly
         {
             try 
             { 
-                Assembly _SubassemblyProxyClassDll = Assembly.LoadFrom(dllFile);
+                Assembly subassemblyProxyAssembly = Assembly.LoadFrom(dllFile);
 
                 // Passing true makes a missing type throw here instead of returning null.
-                Type _SubassemblyProxyClassType = _SubassemblyProxyClassDll.GetType("Autodesk.SubassemblyComposer.CivilRuntime.PASSEIO_COM_BASE", true);
+                Type subassemblyProxyType = subassemblyProxyAssembly.GetType("Autodesk.SubassemblyComposer.CivilRuntime.PASSEIO_COM_BASE", true);
 
-                _DrawMethod = _SubassemblyProxyClassType.GetMethod("Draw");
-                _GetLogicalNamesMethod = _SubassemblyProxyClassType.GetMethod("GetLogicalNames");
-                _GetInputParametersMethod = _SubassemblyProxyClassType.GetMethod("GetInputParameters");
-                _GetOutputParametersMethod = _SubassemblyProxyClassType.GetMethod("GetOutputParameters");
-                _subassemblyProxy = Activator.CreateInstance(_SubassemblyProxyClassType);
+                _DrawMethod = subassemblyProxyType.GetMethod("Draw");
+                _GetLogicalNamesMethod = subassemblyProxyType.GetMethod("GetLogicalNames");
+                _GetInputParametersMethod = subassemblyProxyType.GetMethod("GetInputParameters");
+                _GetOutputParametersMethod = subassemblyProxyType.GetMethod("GetOutputParameters");
+                _subassemblyProxy = Activator.CreateInstance(subassemblyProxyType);
             }
             catch (Exception ex)
             {

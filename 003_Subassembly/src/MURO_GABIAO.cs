@@ -11,8 +11,8 @@ namespace Subassembly
 		{
 			// The helper library sits beside this assembly, but the template is looked for beside
 			// the host executable.
-			string assemblyDicrectory = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
-			string proxyDllFile = System.IO.Path.Combine(assemblyDicrectory, "1e5cdb2e637a4a188d94778dcc0b2e6b_Proxy.dll");
+			string assemblyDirectory = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location);
+			string proxyDllFile = System.IO.Path.Combine(assemblyDirectory, "1e5cdb2e637a4a188d94778dcc0b2e6b_Proxy.dll");
 
 			string executableDirectory = System.IO.Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath);
 			string templateFile = System.IO.Path.Combine(executableDirectory, "ProxyDllTemplate.tpl");
@@ -35,11 +35,7 @@ namespace Subassembly
 				source = source.Replace("%XamlFileName_Proxy%", "1e5cdb2e637a4a188d94778dcc0b2e6b");
 				source = source.Replace("%Version_Proxy%", "13.3.641.0");
 
- 				string assemblyReferenced1 = "System.Windows.Forms.dll";
- 				string assemblyReferenced2 = "Microsoft.CSharp.dll";
- 				string assemblyReferenced3 = "System.dll";
-
-				string[] assembliesReferenced = {assemblyReferenced1, assemblyReferenced2, assemblyReferenced3};
+				string[] assembliesReferenced = {"System.Windows.Forms.dll", "Microsoft.CSharp.dll", "System.dll"};
 
 				// Removing the old library first means a failed compile leaves no outdated copy
 				// behind to be loaded later.
@@ -84,11 +80,11 @@ namespace Subassembly
 
 			using (Microsoft.CSharp.CSharpCodeProvider provider = new Microsoft.CSharp.CSharpCodeProvider())
 			{
-			System.CodeDom.Compiler.CompilerResults cr = provider.CompileAssemblyFromSource(cp, sourceCodes);
-			if (cr.Errors.HasErrors)
-			{
-				throw new System.ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
-			}
+				System.CodeDom.Compiler.CompilerResults cr = provider.CompileAssemblyFromSource(cp, sourceCodes);
+				if (cr.Errors.HasErrors)
+				{
+					throw new System.ApplicationException("Failed to compile assembly from source!" + cr.Errors.ToString());
+				}
 			}
 		}
 
