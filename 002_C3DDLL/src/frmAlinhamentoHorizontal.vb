@@ -30,7 +30,7 @@ Public Class frmAlinhamentoHorizontal
     Private g_alignArr() As Object
     Private sCaptionArr() As String
 
-    Private Sub frmHorizontalporEstaca_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmAlinhamentoHorizontal_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
 
         Try
             ' These globals are shared with the command class; once cleared, the next run must set
@@ -45,14 +45,12 @@ Public Class frmAlinhamentoHorizontal
 
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAlinhamentoHorizontal_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            Dim argArr(0 To 4) As Object
             ' Load needs the shared Civil objects set before the form opens; FormClosed and Cancel
             ' clear them again.
             g_sFileName = DLLC3DDLLCommands.g_oCivilApp.Path
             Dim acadApp As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-            Dim acadDb As Database = acadApp.Database
             Dim sDocname As String = acadApp.Name
             ' The default report path is the drawing's directory plus a fixed file name.
             g_reportFileName = Util.getDiretorio(sDocname) & "RelAlinhamentoHorizontal.xls"
@@ -89,7 +87,6 @@ Public Class frmAlinhamentoHorizontal
         Dim iRosterIncrement As Long
         Dim oAlignment As AeccAlignment
         Dim oAeccSite As AeccSite
-        Dim staEquation As String
         Dim item As Windows.Forms.ListViewItem
 
         ' The early exit needs both sources empty; either one alone still fills the grid.
@@ -104,8 +101,6 @@ Public Class frmAlinhamentoHorizontal
         ReDim Preserve g_alignArr(iRosterIncrement)
 
         For Each oAlignment In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
-            staEquation = CStr(oAlignment.StationIndexIncrement)
-
             item = New Windows.Forms.ListViewItem()
             item.SubItems.Add(oAlignment.Name)
             item.SubItems.Add(oAlignment.Description)
@@ -128,7 +123,6 @@ Public Class frmAlinhamentoHorizontal
 
             For Each oAlignment In oAeccSite.Alignments
                 item = New Windows.Forms.ListViewItem()
-                staEquation = CStr(oAlignment.StationIndexIncrement)
                 item.SubItems.Add(oAlignment.Name)
                 item.SubItems.Add(oAlignment.Description)
                 item.SubItems.Add(Util.formataEstacaExibeAlinhHorizontal(oAlignment, oAlignment.StartingStation))
@@ -247,7 +241,7 @@ Public Class frmAlinhamentoHorizontal
             item.SubItems(4).Text = EndStaEdit.Text
         End If
     End Sub
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         If e.KeyChar <> ChrW(Keys.Back) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
             Beep()
             e.Handled = Not Char.IsControl(e.KeyChar)
@@ -319,7 +313,7 @@ Public Class frmAlinhamentoHorizontal
     End Sub
 
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
 
         Dim checkHardLock As String
         Dim itemNumberLoop, totalItems As Integer
@@ -444,7 +438,7 @@ Public Class frmAlinhamentoHorizontal
     End Sub
 
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim fileDialog As New System.Windows.Forms.SaveFileDialog
             fileDialog.DefaultExt = "xls"

@@ -47,7 +47,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmAlinhamentoHorizontalComplementar_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             ' The licence check runs before anything touches the drawing. On failure the form
             ' closes through the same path as Cancel.
@@ -59,14 +59,9 @@ Public Class frmAlinhamentoHorizontalComplementar
                 Exit Sub
             End If
 
-            Dim g_valueArr(4) As Object
             g_sFileName = g_oCivilApp.Path
 
             Dim oAcadDoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-            Dim oAcadDb As Autodesk.AutoCAD.DatabaseServices.Database
-
-            oAcadDb = oAcadDoc.Database
-
             Dim sDwgName As String
 
             sDwgName = oAcadDoc.Name
@@ -74,7 +69,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             ' to that same name unless the user picks another.
             g_reportFileName = getDiretorio(sDwgName) & "RelAlinhamentoHorizontalComplementar.xls"
 
-            ' This sets a default of 50 for feet and 25 otherwise. ExecuteButton_Click1 refuses to
+            ' This sets a default of 50 for feet and 25 otherwise. ExecuteButton_Click refuses to
             ' run when the increment is below 0.01.
             g_staInc = GetDefaultInc()
 
@@ -112,7 +107,6 @@ Public Class frmAlinhamentoHorizontalComplementar
         End If
 
         Dim i As Long
-        Dim sAlignArr As String
 
         Dim oSite As AeccSite
         Dim oAlign As AeccAlignment
@@ -120,16 +114,15 @@ Public Class frmAlinhamentoHorizontalComplementar
         Dim oItem As ListViewItem
 
         i = 0
-        Dim yn As Long
+        Dim nAlignTotal As Long
 
-        yn = g_oAeccDoc.AlignmentsSiteless.Count
-        ' ReDim with upper bound yn gives yn + 1 slots. The array always ends up one slot longer
-        ' than the number of rows.
-        ReDim Preserve g_alignArr(yn)
+        nAlignTotal = g_oAeccDoc.AlignmentsSiteless.Count
+        ' ReDim with upper bound nAlignTotal gives nAlignTotal + 1 slots. The array always ends up
+        ' one slot longer than the number of rows.
+        ReDim Preserve g_alignArr(nAlignTotal)
 
         For Each oAlign In g_oAeccDoc.AlignmentsSiteless
 
-            sAlignArr = oAlign.StationIndexIncrement
             oItem = New ListViewItem()
 
             ' Column 0 ("Incluir") is the item's own empty text with its checkbox. The SubItems
@@ -147,7 +140,7 @@ Public Class frmAlinhamentoHorizontalComplementar
             CheckBox1.Checked = True
             ' g_alignArr is kept in the same order as the ListView rows: siteless alignments
             ' first, then each site's alignments. A row's Index is therefore its alignment's slot,
-            ' which both ExecuteButton_Click1 and ListView_SelectedIndexChanged rely on. Adding
+            ' which both ExecuteButton_Click and ListView_SelectedIndexChanged rely on. Adding
             ' rows in any other order breaks that pairing.
             g_alignArr(i) = oAlign
             i = i + 1
@@ -156,14 +149,12 @@ Public Class frmAlinhamentoHorizontalComplementar
         Next
 
         For Each oSite In g_oAeccDb.Sites
-            yn = yn + oSite.Alignments.Count
-            ReDim Preserve g_alignArr(yn)
+            nAlignTotal = nAlignTotal + oSite.Alignments.Count
+            ReDim Preserve g_alignArr(nAlignTotal)
 
             For Each oAlign In oSite.Alignments
 
                 oItem = New ListViewItem()
-                sAlignArr = oAlign.StationIndexIncrement
-
                 oItem.SubItems.Add(oAlign.Name)
                 oItem.SubItems.Add(oAlign.Description)
                 oItem.SubItems.Add(formataEstacaExibeAlinhHorizontal(oAlign, oAlign.StartingStation))
@@ -223,15 +214,12 @@ Public Class frmAlinhamentoHorizontalComplementar
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Try
-            Dim zeroVal As Long
-            zeroVal = 0
-
             Dim helpFile As String
 
             helpFile = getReportsHelpFile()
 
             '	Stations List
-            ReportsHH_hWnd = ReportsHtmlHelp(zeroVal, helpFile, 15, 5790)
+            ReportsHH_hWnd = ReportsHtmlHelp(0, helpFile, 15, 5790)
 
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -242,7 +230,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         Try
             'Only allow numerics and backspaces to get into NumStaPts
             If ((e.KeyChar <> ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And _
-                (e.KeyChar <> CChar("."))) And e.KeyChar <> "+" And e.KeyChar <> "-" Then
+                (e.KeyChar <> "."c)) And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
                 e.Handled = Not Char.IsControl(e.KeyChar)
             End If
@@ -304,10 +292,10 @@ Public Class frmAlinhamentoHorizontalComplementar
         End If
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         'Only allow numerics and backspaces to get into NumStaPts
         If ((e.KeyChar <> ChrW(Keys.Back)) And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And _
-            (e.KeyChar <> CChar("."))) And e.KeyChar <> "+" And e.KeyChar <> "-" Then
+            (e.KeyChar <> "."c)) And e.KeyChar <> "+" And e.KeyChar <> "-" Then
             Beep()
             e.Handled = Not Char.IsControl(e.KeyChar)
         End If
@@ -384,7 +372,7 @@ Public Class frmAlinhamentoHorizontalComplementar
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
 
             Dim errorString As String = ChecaHardLock()
@@ -529,7 +517,7 @@ Public Class frmAlinhamentoHorizontalComplementar
 
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
         Try
             Dim SaveDialog As New SaveFileDialog
             SaveDialog.DefaultExt = "xls"

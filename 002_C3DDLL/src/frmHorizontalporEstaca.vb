@@ -38,7 +38,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub ReportForm_AlignStaInc_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmHorizontalporEstaca_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
             ' A non-empty message from ChecaHardLock means the check failed, and the form closes
@@ -50,12 +50,9 @@ Public Class frmHorizontalporEstaca
                 Exit Sub
             End If
 
-            Dim profArr(4) As Object
-
             g_sFileName = DLLC3DDLLCommands.g_oCivilApp.Path ' esta linha faz com que o aplicativo trave se for chamada antes da escolha do alinhamento correto quando existirem dois mesmo alinhamentos no mesmo arquivo.
 
             Dim oDoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-            Dim oDb As Autodesk.AutoCAD.DatabaseServices.Database = oDoc.Database()
             Dim sFile As String = oDoc.Name
             ' By default, the report goes in the drawing's directory under a fixed file name.
             g_reportFileName = Util.getDiretorio(sFile) & "RelHorizontalporEstaca.xls"
@@ -91,7 +88,6 @@ Public Class frmHorizontalporEstaca
         Dim oSites As AeccSites
         Dim oAlignment As AeccAlignment
         Dim listitem As ListViewItem
-        Dim sSta As String
         Dim lCount As Long
         Dim lTotalCount As Long
 
@@ -107,7 +103,6 @@ Public Class frmHorizontalporEstaca
             ReDim Preserve g_alignArr(lTotalCount)
 
             For Each oAlignment In DLLC3DDLLCommands.g_oAeccDoc.AlignmentsSiteless
-                sSta = CStr(oAlignment.StationIndexIncrement)
                 ' The item is created with no text so that column 0 shows only the checkbox. The
                 ' first SubItems.Add then lands at index 1, which is why nNameIndex is 1 and the
                 ' station columns are 3 and 4.
@@ -130,7 +125,6 @@ Public Class frmHorizontalporEstaca
                 ReDim Preserve g_alignArr(lTotalCount)
                 For Each oAlignment In oSite.Alignments
                     listitem = New ListViewItem
-                    sSta = CStr(oAlignment.StationIndexIncrement)
                     listitem.SubItems.Add(oAlignment.Name)
                     listitem.SubItems.Add(oAlignment.Description)
                     listitem.SubItems.Add(oAlignment.GetStationStringWithEquations(oAlignment.StartingStation))
@@ -176,10 +170,9 @@ Public Class frmHorizontalporEstaca
 
     Private Sub HelpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpButton.Click
         Try
-            Dim param As Long = 0
             Dim argHelpFile As String
             argHelpFile = General.getReportsHelpFile()
-            General.ReportsHH_hWnd = General.ReportsHtmlHelp(param, argHelpFile, 15, &H169E)
+            General.ReportsHH_hWnd = General.ReportsHtmlHelp(0, argHelpFile, 15, 5790)
         Catch Err As Autodesk.AutoCAD.Runtime.Exception
 
             MsgBox(Err.Message)
@@ -191,7 +184,7 @@ Public Class frmHorizontalporEstaca
             ' Digits, '.', '+', '-' and backspace are the accepted station characters. Any other
             ' key beeps and is kept out, bar control keys such as Ctrl+V, so parsing in LostFocus
             ' still checks the text.
-            If e.KeyChar <> ControlChars.Back And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
+            If e.KeyChar <> ControlChars.Back And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
                 e.Handled = Not Char.IsControl(e.KeyChar)
             End If
@@ -256,10 +249,10 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub StartStaEdit_KeyPress1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
+    Private Sub StartStaEdit_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles StartStaEdit.KeyPress
         Try
 
-            If e.KeyChar <> ControlChars.Back And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And CStr(e.KeyChar) <> "+" And CStr(e.KeyChar) <> "-" Then
+            If e.KeyChar <> ControlChars.Back And (e.KeyChar < "0"c Or e.KeyChar > "9"c) And e.KeyChar <> "."c And e.KeyChar <> "+" And e.KeyChar <> "-" Then
                 Beep()
                 e.Handled = Not Char.IsControl(e.KeyChar)
             End If
@@ -339,7 +332,7 @@ Public Class frmHorizontalporEstaca
         End Try
     End Sub
 
-    Private Sub ExecuteButton_Click1(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
+    Private Sub ExecuteButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExecuteButton.Click
         Try
             ' The lock is checked again before writing, not only at load.
             Dim msg As String = Util.ChecaHardLock()
@@ -396,8 +389,8 @@ Public Class frmHorizontalporEstaca
             End If
 
             ProgressBar.Value = 10
-            Dim offy As Long
-            offy = 4
+            Dim newRow As Long
+            newRow = 4
 
             For i = 0 To ListView.Items.Count - 1
                 oItem = ListView.Items(i)
@@ -414,12 +407,12 @@ Public Class frmHorizontalporEstaca
                         staIni = Util.valorEstaca(oItem.SubItems(nStationStartIndex).Text, oAlignment)
                         staFin = Util.valorEstaca(oItem.SubItems(nStationEndIndex).Text, oAlignment)
                         Dim ret As String
-                        ' offy is the row position handed to the writer. Each call returns the
+                        ' newRow is the row position handed to the writer. Each call returns the
                         ' next position as a number string. Any other return is an error message,
                         ' and the run stops there.
-                        ret = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, staIni, staFin, g_reportFileName, offy)
+                        ret = ReportWriter.AppendReportHorizontalPorEstaca(oAlignment, staIni, staFin, g_reportFileName, newRow)
                         If IsNumeric(ret) = True Then
-                            offy = Convert.ToInt32(ret)
+                            newRow = Convert.ToInt32(ret)
                         Else
                             MsgBox(ret)
                             Exit Sub
@@ -460,7 +453,7 @@ Public Class frmHorizontalporEstaca
         g_oAlignment = g_alignArr(ListView.SelectedItems(0).Index)
     End Sub
 
-    Private Sub FileSelectionButton_Click_(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
+    Private Sub FileSelectionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileSelectionButton.Click
 
         Try
             Dim FileSave As New SaveFileDialog()
